@@ -117,7 +117,9 @@ Public Class Range
 
     Public WriteOnly Property NumberFormat As String
         Set(formato As String)
-            rango.Style.NumberFormat.Format = formato
+            ' The form sets its column's format once per cell; setting it again would restyle
+            ' every cell of the column each time.
+            If rango.Style.NumberFormat.Format <> formato Then rango.Style.NumberFormat.Format = formato
         End Set
     End Property
 
