@@ -10,10 +10,10 @@ Public Class FormMandarAExcel
     Private CONSERVAR_FORMATO As Boolean
     Private CONVERTIR_TABLA As Boolean = False
     ''' <summary>
-    ''' Excel starts when the form is created and is released at the end of GuardarExcel, so each
-    ''' form instance serves a single Excel export.
+    ''' Excel starts when an Excel export begins and is quit and released at the end of GuardarExcel,
+    ''' so each form instance serves a single Excel export and a CSV export never starts it.
     ''' </summary>
-    Private excelApp As Excel.Application = New Excel.Application
+    Private excelApp As Excel.Application
     'Barra de progreso
     Dim avance As Double = 0
     Public Sub ExportarDatosExcel(DataGridView1 As DataGridView, titulo As String, Optional nombreArchivo As String = Nothing)
@@ -181,6 +181,8 @@ Public Class FormMandarAExcel
         Try
             ' Letter of the last column, used for the title merge and the border ranges.
             Dim letraColumna As String = ObtenerLetraColumna(dataTable1.Columns.Count)
+            ' Without alerts, quitting discards a workbook that was not saved instead of asking.
+            excelApp = New Excel.Application With {.DisplayAlerts = False}
             Dim libro As Excel.Workbook = excelApp.Workbooks.Add()
             Dim hoja As Excel.Worksheet = libro.Sheets(1)
 
@@ -224,8 +226,8 @@ Public Class FormMandarAExcel
                         ' Only Decimal and Double get the number format. DBNull cells and other
                         ' types keep the column's existing format.
                         If tipoValor Is GetType(Decimal) OrElse tipoValor Is GetType(Double) Then
-                            'Si es numero se le agrega el formato de 2 decimales separados y con . en miles
-                            range3.EntireColumn.NumberFormat = "#" & System.Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberGroupSeparator & "0" & System.Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator & "00"
+                            'Si es numero se le agrega el formato de 2 decimales con separador de miles, que Excel muestra con los de su configuración regional
+                            range3.EntireColumn.NumberFormat = "#" & System.Globalization.CultureInfo.InvariantCulture.NumberFormat.NumberGroupSeparator & "0" & System.Globalization.CultureInfo.InvariantCulture.NumberFormat.NumberDecimalSeparator & "00"
                         End If
                     End If
                     range3.Value = valor
@@ -239,6 +241,8 @@ Public Class FormMandarAExcel
             GuardarExcel(nombreArchivo, libro, hoja)
 
         Catch ex As Exception
+            ' An error before the save leaves the workbook unsaved, and quitting discards it.
+            excelApp?.Quit()
             MessageBox.Show(ex.Message, "ERROR", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
         ' Runs after success or after an error has been shown, so the window never stays open
@@ -255,7 +259,7 @@ Public Class FormMandarAExcel
         dialogo.InitialDirectory = Environment.GetFolderPath(Environment.SpecialFolder.Desktop)
         dialogo.FileName = EliminarCaracteresNoValidos(nombreArchivo)
 
-        ' Only an accepted dialog saves the workbook, closes it and quits Excel.
+        ' Only an accepted dialog saves the workbook; a cancelled one quits Excel, discarding it.
         If dialogo.ShowDialog() = DialogResult.OK Then
             Dim rutaArchivo As String = dialogo.FileName
             libro.SaveAs(rutaArchivo)
@@ -263,6 +267,7 @@ Public Class FormMandarAExcel
             excelApp.Quit()
             MessageBox.Show($"Archivo guardado correctamente con el nombre de: {Path.GetFileName(rutaArchivo)}", "DOCUMENTO GUARDADO", MessageBoxButtons.OK, MessageBoxIcon.Information)
         Else
+            excelApp.Quit()
             MessageBox.Show("La operación a sido cancelada por lo que no se ha guardado ningún archivo.", "ARCHIVO SIN GUARDAR", MessageBoxButtons.OK, MessageBoxIcon.Information)
         End If
 
@@ -333,24 +338,36 @@ Public Class FormMandarAExcel
         Dim sb As New StringBuilder()
 
         If conEncabezados Then
-            ' Names and values are joined with commas exactly as they stand, without quoting.
-            Dim fila As String = String.Join(",", DataTable1.Columns.Cast(Of DataColumn).Select(Function(c) c.ColumnName).ToArray())
+            ' Names and values are joined with commas, each quoted where CampoCSV needs it.
+            Dim fila As String = String.Join(",", DataTable1.Columns.Cast(Of DataColumn).Select(Function(c) CampoCSV(c.ColumnName)).ToArray())
             sb.AppendLine(fila)
         End If
 
         For i As Long = 0 To DataTable1.Rows.Count - 1
             Dim dataRow As DataRow = DataTable1.Rows(CInt(i))
             ' DBNull values become empty fields, since their ToString is empty.
-            Dim fila As String = String.Join(",", dataRow.ItemArray.Select(Function(item) item.ToString()).ToArray())
+            Dim fila As String = String.Join(",", dataRow.ItemArray.Select(Function(item) CampoCSV(item)).ToArray())
             sb.AppendLine(fila)
             ' Called once per row, so the rows add 100 for tables and 50 after a grid conversion.
             ActualizarLabelPorcentajeCSV(DataTable1.Rows.Count, 3)
         Next
 
-        GuardarCSV(nombreArchivo, sb)
-        ' Closes the window after the file has been saved or the dialog has been cancelled.
-        Me.Close()
+        Try
+            GuardarCSV(nombreArchivo, sb)
+        Finally
+            ' Closes the window after the file has been saved, the dialog cancelled or the save failed.
+            Me.Close()
+        End Try
     End Sub
+
+    ' A field holding a comma, a quote or a line break goes between quotes, its quotes doubled.
+    Private Function CampoCSV(valor As Object) As String
+        Dim texto As String = valor.ToString()
+        If texto.IndexOfAny({","c, """"c, ControlChars.Cr, ControlChars.Lf}) >= 0 Then
+            Return """" & texto.Replace("""", """""") & """"
+        End If
+        Return texto
+    End Function
 
 
     Private Sub GuardarCSV(nombreArchivo As String, stringBulider As StringBuilder)

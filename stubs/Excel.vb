@@ -21,7 +21,10 @@ End Enum
 Public Class Application
     Public ReadOnly Property Workbooks As New Workbooks
 
-    ' Nothing runs behind the stand-in, so quitting only closes the workbooks still open.
+    ' The stand-in shows no alerts.
+    Public Property DisplayAlerts As Boolean = True
+
+    ' Nothing runs behind the stand-in, so quitting only closes the workbooks still open, unsaved.
     Public Sub Quit()
         For Each libro As Workbook In Workbooks.abiertos.ToArray()
             libro.Close()

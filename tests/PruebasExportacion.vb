@@ -58,7 +58,7 @@ Public Class PruebasExportacion
         dt.Columns.Add("Cantidad", GetType(Integer))
         dt.Columns.Add("Precio", GetType(Double))
         dt.Columns.Add("Fecha", GetType(Date))
-        dt.Rows.Add("Pan", 3, 1.5, New Date(2026, 1, 15))
+        dt.Rows.Add("Pan ""casero"", integral", 3, 1.5, New Date(2026, 1, 15))
         dt.Rows.Add("Leche", 2, DBNull.Value, DBNull.Value)
         Return dt
     End Function
@@ -67,7 +67,8 @@ Public Class PruebasExportacion
         Return New XLWorkbook(Path.Combine(carpeta, nombre)).Worksheet(1)
     End Function
 
-    Private Shared ReadOnly formatoNumero As String = "#" & Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberGroupSeparator & "0" & Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator & "00"
+    ' Excel reads NumberFormat with its own separators, whatever the culture.
+    Private Const formatoNumero As String = "#,0.00"
 
     <Fact>
     Public Sub GrillaAExcelComoTextoSinLaFilaNueva()
@@ -108,13 +109,19 @@ Public Class PruebasExportacion
 
     <Fact>
     Public Sub GrillaAExcelConservandoFormato()
-        Exportar(Sub(f) f.ExportarDatosExcel_ConservarFormato(Grilla("Producto", "Precio"), "Ventas"))
+        Dim cultura As Globalization.CultureInfo = Globalization.CultureInfo.CurrentCulture
+        Globalization.CultureInfo.CurrentCulture = New Globalization.CultureInfo("es-ES")
+        Try
+            Exportar(Sub(f) f.ExportarDatosExcel_ConservarFormato(Grilla("Producto", "Precio"), "Ventas"))
+        Finally
+            Globalization.CultureInfo.CurrentCulture = cultura
+        End Try
 
         Dim h As IXLWorksheet = Hoja("Ventas.xlsx")
         Assert.Equal(2.25, h.Cell("B5").GetDouble())
         Assert.Equal(formatoNumero, h.Column(2).Style.NumberFormat.Format)
         Assert.Equal(XLDataType.Text, h.Cell("A4").DataType)
-        Assert.EndsWith("100.00%", progreso)
+        Assert.EndsWith("100,00%", progreso)
     End Sub
 
     <Fact>
@@ -138,7 +145,7 @@ Public Class PruebasExportacion
 
         Dim filas As String() = File.ReadAllLines(Path.Combine(carpeta, "Con.csv"))
         Assert.Equal("Producto,Cantidad,Precio,Fecha", filas(0))
-        Assert.Equal($"Pan,3,{1.5},{New Date(2026, 1, 15)}", filas(1))
+        Assert.Equal($"""Pan """"casero"""", integral"",3,{1.5},{New Date(2026, 1, 15)}", filas(1))
         Assert.Equal("Leche,2,,", filas(2))
         Assert.Equal(filas.Skip(1), File.ReadAllLines(Path.Combine(carpeta, "Sin.csv")))
         Assert.Equal({"DOCUMENTO GUARDADO", "DOCUMENTO GUARDADO"}, avisos)
