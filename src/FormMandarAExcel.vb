@@ -203,7 +203,6 @@ Public Class FormMandarAExcel
             'Este es el proceso en el que se sacan los nombres de las columnas a excel
             For x As Integer = 0 To dataTable1.Columns.Count - 1
                 ActualizarLabelPorcentajeExcel(dataTable1.Columns.Count, 3)
-                Dim range2 As Excel.Range = CType(hoja.Cells(3, x + 1), Excel.Range)
                 hoja.Cells(3, x + 1) = dataTable1.Columns(x).ColumnName
             Next
             '*********************************************************************************************************************
@@ -215,7 +214,7 @@ Public Class FormMandarAExcel
                 For y As Integer = 0 To dataTable1.Rows.Count - 1
                     ' The total is cells, not rows, because this is called once per cell.
                     ActualizarLabelPorcentajeExcel(dataTable1.Columns.Count * dataTable1.Rows.Count, 4)
-                    Dim range3 As Excel.Range = CType(hoja.Cells(y + 4, x + 1), Excel.Range)
+                    Dim range3 As Excel.Range = hoja.Cells(y + 4, x + 1)
                     Dim valor As Object = dataTable1.Rows(y)(x)
                     If CONSERVAR_FORMATO = False Then
                         ' The text format must be set before Value is assigned, so numbers and
@@ -290,7 +289,7 @@ Public Class FormMandarAExcel
 
     Private Sub DibujarBordes(numeroColumnas As Integer, hoja As Excel.Worksheet, letraColumna As String)
         ' rango1 covers the header row plus every data row. The title row is left without borders.
-        Dim rango1 As Excel.Range = hoja.Range($"A3", $"{letraColumna}{(numeroColumnas + 3).ToString()}")
+        Dim rango1 As Excel.Range = hoja.Range("A3", $"{letraColumna}{numeroColumnas + 3}")
         rango1.Font.Size = 8
         'Dibujar borde alrededor del rango
         rango1.Borders.LineStyle = Excel.XlLineStyle.xlContinuous
@@ -307,7 +306,7 @@ Public Class FormMandarAExcel
         rango1.Borders(Excel.XlBordersIndex.xlEdgeRight).LineStyle = Excel.XlLineStyle.xlContinuous
         rango1.Borders(Excel.XlBordersIndex.xlEdgeRight).Weight = Excel.XlBorderWeight.xlThin
         'Poner el texto de la fila que contiene los nombres de las columnas en negrita
-        Dim rango2 As Excel.Range = hoja.Range($"A3", $"{letraColumna}3")
+        Dim rango2 As Excel.Range = hoja.Range("A3", $"{letraColumna}3")
         rango2.Font.Bold = True
         rango2.Borders(Excel.XlBordersIndex.xlEdgeBottom).LineStyle = Excel.XlLineStyle.xlContinuous
         rango2.Borders(Excel.XlBordersIndex.xlEdgeBottom).Weight = Excel.XlBorderWeight.xlThin
@@ -343,8 +342,8 @@ Public Class FormMandarAExcel
             sb.AppendLine(fila)
         End If
 
-        For i As Long = 0 To DataTable1.Rows.Count - 1
-            Dim dataRow As DataRow = DataTable1.Rows(CInt(i))
+        For i As Integer = 0 To DataTable1.Rows.Count - 1
+            Dim dataRow As DataRow = DataTable1.Rows(i)
             ' DBNull values become empty fields, since their ToString is empty.
             Dim fila As String = String.Join(",", dataRow.ItemArray.Select(Function(item) CampoCSV(item)).ToArray())
             sb.AppendLine(fila)
