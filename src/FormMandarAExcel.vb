@@ -287,9 +287,9 @@ Public Class FormMandarAExcel
         Return nombreArchivo
     End Function
 
-    Private Sub DibujarBordes(numeroColumnas As Integer, hoja As Excel.Worksheet, letraColumna As String)
+    Private Sub DibujarBordes(numeroFilas As Integer, hoja As Excel.Worksheet, letraColumna As String)
         ' rango1 covers the header row plus every data row. The title row is left without borders.
-        Dim rango1 As Excel.Range = hoja.Range("A3", $"{letraColumna}{numeroColumnas + 3}")
+        Dim rango1 As Excel.Range = hoja.Range("A3", $"{letraColumna}{numeroFilas + 3}")
         rango1.Font.Size = 8
         'Dibujar borde alrededor del rango
         rango1.Borders.LineStyle = Excel.XlLineStyle.xlContinuous
@@ -369,7 +369,7 @@ Public Class FormMandarAExcel
     End Function
 
 
-    Private Sub GuardarCSV(nombreArchivo As String, stringBulider As StringBuilder)
+    Private Sub GuardarCSV(nombreArchivo As String, stringBuilder As StringBuilder)
         Using dialog As New SaveFileDialog()
             dialog.Filter = "Archivos CSV (*.csv)|*.csv"
             dialog.Title = "Guardar archivo CSV"
@@ -378,7 +378,7 @@ Public Class FormMandarAExcel
             If dialog.ShowDialog() = DialogResult.OK Then
                 Dim filePath = dialog.FileName
                 ' Encoding.UTF8 writes a byte order mark at the start of the file.
-                File.WriteAllText(filePath, stringBulider.ToString(), encoding:=Encoding.UTF8)
+                File.WriteAllText(filePath, stringBuilder.ToString(), encoding:=Encoding.UTF8)
                 MessageBox.Show($"Archivo guardado correctamente con el nombre de: {Path.GetFileName(filePath)}", "DOCUMENTO GUARDADO", MessageBoxButtons.OK, MessageBoxIcon.Information)
             Else
                 MessageBox.Show("La operación a sido cancelada por lo que no se ha guardado ningún archivo.", "ARCHIVO SIN GUARDAR", MessageBoxButtons.OK, MessageBoxIcon.Information)
