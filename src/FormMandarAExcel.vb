@@ -226,7 +226,7 @@ Public Class FormMandarAExcel
                         ' types keep the column's existing format.
                         If tipoValor Is GetType(Decimal) OrElse tipoValor Is GetType(Double) Then
                             'Si es numero se le agrega el formato de 2 decimales con separador de miles, que Excel muestra con los de su configuración regional
-                            range3.EntireColumn.NumberFormat = "#" & System.Globalization.CultureInfo.InvariantCulture.NumberFormat.NumberGroupSeparator & "0" & System.Globalization.CultureInfo.InvariantCulture.NumberFormat.NumberDecimalSeparator & "00"
+                            range3.EntireColumn.NumberFormat = "#,0.00"
                         End If
                     End If
                     range3.Value = valor
